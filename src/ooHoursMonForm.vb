@@ -44,8 +44,8 @@ Partial Public Class ooHoursMonForm
         ' completed sit beneath it.
         monfolder = properties(0)
         logFolder = monfolder + "\logs"
-        subFolder = monfolder + "\submitted"
-        compFolder = monfolder + "\completed"
+        subFolder = Path.Combine(monfolder, "submitted")
+        compFolder = Path.Combine(monfolder, "completed")
         ' Monitoring.txt marks the folder as already monitored. Only the instance that creates it
         ' sets up watchers and shows the form, and the file is deleted again on Closing.
         If Not File.Exists(monfolder + "\" + monFileName) Then
