@@ -4,11 +4,11 @@ Class myOOComparerSorter
 
     Public Function Compare(x As myOOScript, y As myOOScript) As Integer Implements Collections.Generic.IComparer(Of myOOScript).Compare
         If x Is Nothing Or y Is Nothing Then Return 0
-        ' If either script is completed, x goes first only when y is completed; every other such
-        ' pair compares as equal.
+        ' If either script is completed, x goes first only when y is completed; a completed x
+        ' goes after a y that is not.
         If x.Status = myOOScript.myScriptStatus.Completed Or y.Status = myOOScript.myScriptStatus.Completed Then
             If y.Status <> myOOScript.myScriptStatus.Completed Then
-                Return 0
+                Return 1
             Else
                 Return -1
             End If
@@ -23,11 +23,11 @@ Class myOOComparerSorter
                         Return x.SubmittedDate.CompareTo(y.SubmittedDate)
                     End If
                 Else
-                    Return If(x.priorityNum > y.priorityNum, -1, 0)
+                    Return If(x.priorityNum > y.priorityNum, -1, 1)
                 End If
             Else
                 If x.ASAP And Not y.ASAP Then Return -1
-                If Not x.ASAP And y.ASAP Then Return 0
+                If Not x.ASAP And y.ASAP Then Return 1
             End If
         End If
 

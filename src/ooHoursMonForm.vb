@@ -17,7 +17,7 @@ Partial Public Class ooHoursMonForm
     Dim subFolder As String = ""
     Dim compFolder As String = ""
     Dim growBox As growTB
-    Dim ooScripts As List(Of myOOScript)
+    Dim ooScripts As New List(Of myOOScript)
     Dim curOOScript As myOOScript = Nothing
     Public Shared revitWindow As AutomationElement = Nothing
     Dim fileSubmitted As Boolean = False
@@ -142,7 +142,6 @@ Partial Public Class ooHoursMonForm
                     If File.Exists(monfolder + "\" + completedFileName) Then File.Delete(monfolder + "\" + completedFileName)
                     tbScript.Text = "Waiting"
                     updLogWindow()
-                    Exit Sub
                 End If
             Catch ex As Exception
                 MsgBox("Failed to delete " + completedFileName)
@@ -259,8 +258,8 @@ Partial Public Class ooHoursMonForm
 
         'read submitted out of hours scripts into ooScripts list
         Dim lfi As FileInfo() = utils.getFiles(subFolder, "*.dat", False, False, Nothing)
-        ' When no .dat files are found, ooScripts keeps its previous value, which is Nothing at
-        ' start-up; moveToRun checks for Nothing.
+        ' When no .dat files are found, ooScripts keeps its previous value, an empty list at
+        ' start-up, so later submissions can be added to it.
         If lfi Is Nothing Then
             dgScripts.Rows.Clear()
         Else
@@ -390,8 +389,9 @@ Partial Public Class ooHoursMonForm
                     dgr.Cells(0).Value = "Deleted"
                     dgr.DefaultCellStyle.BackColor = Color.PaleVioletRed
                     ' The script is moved out of submitted and into completed with a .del
-                    ' extension, so it can no longer be picked up.
+                    ' extension, and leaves the run list, so it can no longer be picked up.
                     File.Move(subFolder + "\" + s, compFolder + "\" + s.Replace(".dat", ".del"))
+                    ooScripts.RemoveAt(findOOScript(dgr))
                 End If
             Next
         Else
