@@ -108,9 +108,7 @@ Module Tests
         Dim f As New ooHoursMonForm
         Check(File.Exists(Path.Combine(mon, "completed", "Old.dat")), "left-over script filed")
         Check(Not File.Exists(Path.Combine(mon, "Completed.txt")) AndAlso File.Exists(Path.Combine(mon, "New.dat")), "Completed.txt removed before the queue runs")
-        SyncLock served
-            served.Add(mon)
-        End SyncLock
+        Serve(mon)
     End Sub
 
     Sub AbortWritesAbortFile()
@@ -192,18 +190,20 @@ Module Tests
 
     ' A monitored folder with submitted/ and completed/, named in AutoOutOfHours.txt; by default the
     ' test's design application runs what is handed to it.
-    Function NewMonitor(name As String, Optional serve As Boolean = True) As String
+    Function NewMonitor(name As String, Optional withDesignApplication As Boolean = True) As String
         Dim mon As String = Path.Combine(autoFolder, name)
         Directory.CreateDirectory(Path.Combine(mon, "submitted"))
         Directory.CreateDirectory(Path.Combine(mon, "completed"))
         File.WriteAllText(Path.Combine(autoFolder, "AutoOutOfHours.txt"), mon & vbCrLf)
-        If serve Then
-            SyncLock served
-                served.Add(mon)
-            End SyncLock
-        End If
+        If withDesignApplication Then Serve(mon)
         Return mon
     End Function
+
+    Sub Serve(mon As String)
+        SyncLock served
+            served.Add(mon)
+        End SyncLock
+    End Sub
 
     Sub Submit(mon As String, name As String, priority As String, start As String, Optional minutesAgo As Integer = 0)
         Dim script As String = Path.Combine(mon, "submitted", name)
