@@ -4,13 +4,13 @@ Class myOOComparerSorter
 
     Public Function Compare(x As myOOScript, y As myOOScript) As Integer Implements Collections.Generic.IComparer(Of myOOScript).Compare
         If x Is Nothing Or y Is Nothing Then Return 0
-        ' If either script is completed, x goes first only when y is completed; a completed x
-        ' goes after a y that is not.
+        ' If either script is completed, a completed script goes after one that is not, and two
+        ' completed scripts compare equal.
         If x.Status = myOOScript.myScriptStatus.Completed Or y.Status = myOOScript.myScriptStatus.Completed Then
             If y.Status <> myOOScript.myScriptStatus.Completed Then
                 Return 1
             Else
-                Return -1
+                Return If(x.Status = myOOScript.myScriptStatus.Completed, 0, -1)
             End If
         Else
             ' Order for scripts not completed: ASAP first, then the larger priorityNum, then the
@@ -339,8 +339,8 @@ Public Class myOOScript
     Public Function decodeString(str As String) As myOOScript
         str = str.TrimEnd(New Char() {"}"c})
         Dim v() As String = str.Split(New Char() {"{"c})
-        ' The file name at index 1 and submitted time at index 4 are not read back.
-        Dim j As New myOOScript With {.Status = CType(CInt(v(0)), myScriptStatus), .Priority = v(2), .Owner = v(3), .StartTime = v(5), .StartedTime = v(6), .Ended = v(7), .RunTime = v(8)}
+        ' The submitted time at index 4 is not read back.
+        Dim j As New myOOScript With {.Status = CType([Enum].Parse(GetType(myScriptStatus), v(0)), myScriptStatus), .FullFileName = v(1), .Priority = v(2), .Owner = v(3), .StartTime = v(5), .StartedTime = v(6), .Ended = v(7), .RunTime = v(8)}
 
         j.FileInfo = New IO.FileInfo(j.FullFileName)
         ' The submitted date comes from the file, not from the decoded text.

@@ -98,6 +98,9 @@ Module Tests
         Dim row As DataGridViewRow = RowOf(f, "JobA.dat")
         Check(row.Cells(0).Value = "Completed" AndAlso row.Cells(7).Value <> "" AndAlso row.Cells(8).Value <> "", "row Completed with Ended and Run Time")
         Check(f.Controls("tbLog").Text.Contains("Ran JobA.dat"), "log shown")
+        ' A night's many completed scripts still sort in the run list.
+        Dim filed As List(Of myOOScript) = Enumerable.Range(0, 40).Select(Function(i) New myOOScript(Path.Combine(mon, "completed", "JobB.dat")) With {.Status = myOOScript.myScriptStatus.Completed}).ToList
+        filed.Sort(CType(Activator.CreateInstance(GetType(myOOScript).Assembly.GetType("OutOfHoursMonitor.myOOComparerSorter")), IComparer(Of myOOScript)))
     End Sub
 
     Sub LeftOverCompletionIsFiledAtStart()
