@@ -11,9 +11,8 @@ Public Class utils
         If String.IsNullOrWhiteSpace(str) Then Return str
         If IsANumber(str.Chars(0)) Then
             Dim numS As String = findFirstNum(str)
-            ' Replace substitutes every occurrence of numS, not just the leading one. With padCnt
-            ' 5, "12abc" becomes "00012abc".
-            Return str.Replace(numS, numS.PadLeft(padCnt, "0"))
+            ' Only the leading number is padded. With padCnt 5, "12abc" becomes "00012abc".
+            Return numS.PadLeft(padCnt, "0") & str.Substring(numS.Length)
         Else
             Return str
         End If
@@ -402,6 +401,7 @@ Public Class utils
         End If
 
         Dim rowList As List(Of DataGridViewRow) = New List(Of DataGridViewRow)
+        Dim filled As Boolean = True
         If impList IsNot Nothing Then
             Try
 
@@ -458,7 +458,7 @@ Public Class utils
                 dGrid.Rows.AddRange(rowList.ToArray)
 
             Catch ex As Exception
-
+                filled = False
             End Try
 
 
@@ -475,9 +475,9 @@ Public Class utils
 
         dGrid.ResumeLayout()
 
-        ' True is returned even when exceptions inside were swallowed; False comes only from a
-        ' missing list or grid.
-        Return True
+        ' False comes from a missing list or grid, or from a failure while building or adding the
+        ' rows.
+        Return filled
 
     End Function
 
@@ -572,9 +572,8 @@ Public Class utils
 
         If backup Then
             If File.Exists(file_Name) Then
-                ' file_Name must contain a period; "log.txt" is backed up as "log.bak", replacing
-                ' any earlier backup.
-                Dim backupName As String = file_Name.Substring(0, file_Name.LastIndexOf(".")) & ".bak"
+                ' "log.txt" and "log" are both backed up as "log.bak", replacing any earlier backup.
+                Dim backupName As String = Path.ChangeExtension(file_Name, ".bak")
                 If File.Exists(backupName) Then
                     File.Delete(backupName)
                 End If
@@ -700,7 +699,7 @@ Public Class utils
             ' was asked for.
             If suffixPos = 0 Then
                 Return str
-            Else
+            ElseIf suffixPos > InStrRev(str, "\") Then
                 str = Left(str, suffixPos - 1)
             End If
 
