@@ -107,8 +107,10 @@ Partial Public Class ooHoursMonForm
             Threading.Thread.Sleep(1000)
             Application.DoEvents()
         End While
-        ' Case-insensitive and matches ".dat" anywhere in the path, not only as the extension.
-        If e.FullPath.ToLower.Contains(".dat") Then
+        ' Case-insensitive and matches ".dat" anywhere in the path, not only as the extension. A copy
+        ' raises Created and Changed, so a file already listed as waiting, or gone, is not added.
+        If e.FullPath.ToLower.Contains(".dat") AndAlso File.Exists(e.FullPath) AndAlso
+            Not ooScripts.Exists(Function(o) o.Status = myOOScript.myScriptStatus.Waiting AndAlso o.FullFileName = e.FullPath) Then
             Dim ooScript As New myOOScript(e.FullPath)
             ooScripts.Add(ooScript)
             addOOScriptToDataGrid(ooScript)
@@ -208,6 +210,7 @@ Partial Public Class ooHoursMonForm
                         File.Move(fullPath, dir + "\" + filen)
                     Catch ex As Exception
                         MsgBox("Failed move to: " + dir + "\" + filen)
+                        Continue While
                     End Try
                     Exit While
                 End If
@@ -216,6 +219,7 @@ Partial Public Class ooHoursMonForm
                     File.Move(fullPath, newFullPath)
                 Catch ex As Exception
                     MsgBox("Failed to move file: " + fullPath)
+                    Continue While
                 End Try
                 Exit While
             End If
@@ -356,7 +360,8 @@ Partial Public Class ooHoursMonForm
     Private Sub cmsRunNow_Click(sender As Object, e As EventArgs) Handles RunNow.Click
         If (dgScripts.SelectedRows.Count > 0) Then
             For Each dgr As DataGridViewRow In dgScripts.SelectedRows
-                If dgr.Visible Then
+                ' A deleted script has left the list and is skipped.
+                If dgr.Visible AndAlso findOOScript(dgr) >= 0 Then
                     ' Column 2 is Priority and column 5 is Start Time. Grid and list are both set
                     ' to ASAP so the next sort puts these scripts first.
                     dgr.Cells(2).Value = "ASAP"
@@ -384,7 +389,8 @@ Partial Public Class ooHoursMonForm
     Private Sub cmsDeleteItem_Click(sender As Object, e As EventArgs) Handles DeleteItem.Click
         If (dgScripts.SelectedRows.Count > 0) Then
             For Each dgr As DataGridViewRow In dgScripts.SelectedRows
-                If dgr.Visible Then
+                ' Only a waiting script is still in submitted to be deleted.
+                If dgr.Visible AndAlso dgr.Cells(0).Value = myOOScript.myScriptStatus.Waiting.ToString Then
                     Dim s As String = CType(dgr.Cells(1).Value, String)
                     dgr.Cells(0).Value = "Deleted"
                     dgr.DefaultCellStyle.BackColor = Color.PaleVioletRed
@@ -405,11 +411,12 @@ Partial Public Class ooHoursMonForm
             If Not File.Exists(monfolder + "\" + completedFileName) Then Exit Sub
             Try
                 ' A Completed.txt left from a previous session means that job ended but was never
-                ' filed. Every .dat in the monitored folder is moved to completed.
+                ' filed. Every .dat in the monitored folder is moved to completed, a name already
+                ' there getting a numeric prefix.
                 fileSubmitted = False
                 File.Delete(monfolder + "\" + completedFileName)
                 For Each fi As FileInfo In utils.getFiles(monfolder, "*.dat", False, True, Nothing)
-                    File.Move(fi.FullName, compFolder + "\" + fi.Name)
+                    moveFile(fi.FullName, compFolder + "\" + fi.Name, False)
                 Next
 
             Catch ex As Exception

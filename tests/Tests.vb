@@ -80,10 +80,12 @@ Module Tests
         Dim mon As String = NewMonitor("submit")
         Dim f As New ooHoursMonForm
         Check(f.Visible AndAlso messages.Last.StartsWith("No files in folder"), "empty queue reported, monitor runs")
+        Submit(mon, "Copied.dat", "low", "2030:1:1:0:0:0")
         Submit(autoFolder, "New.dat", "low", "asap")
         File.Move(Path.Combine(autoFolder, "submitted", "New.dat"), Path.Combine(mon, "submitted", "New.dat"))
         WaitFor(Function() File.Exists(Path.Combine(mon, "completed", "New.dat")), "new submission run and filed")
         Check(RowOf(f, "New.dat").Cells(0).Value = "Completed", "new submission listed")
+        Check(Grid(f).Rows.Cast(Of DataGridViewRow).Count(Function(r) r.Cells(1).Value = "Copied.dat") = 1, "a copied script listed once")
     End Sub
 
     Sub CompletionFilesScriptAndStartsNext()
@@ -106,12 +108,13 @@ Module Tests
     Sub LeftOverCompletionIsFiledAtStart()
         Dim mon As String = NewMonitor("leftover", False)
         File.WriteAllText(Path.Combine(mon, "Old.dat"), "run in an earlier session")
+        File.WriteAllText(Path.Combine(mon, "completed", "Old.dat"), "filed before")
         File.WriteAllText(Path.Combine(mon, "Completed.txt"), "Completed")
         Submit(mon, "New.dat", "high", "asap")
         Dim f As New ooHoursMonForm
-        Check(File.Exists(Path.Combine(mon, "completed", "Old.dat")), "left-over script filed")
-        Check(Not File.Exists(Path.Combine(mon, "Completed.txt")) AndAlso File.Exists(Path.Combine(mon, "New.dat")), "Completed.txt removed before the queue runs")
         Serve(mon)
+        Check(File.Exists(Path.Combine(mon, "completed", "[1]Old.dat")), "left-over script filed beside a namesake")
+        Check(Not File.Exists(Path.Combine(mon, "Completed.txt")) AndAlso File.Exists(Path.Combine(mon, "New.dat")), "Completed.txt removed before the queue runs")
     End Sub
 
     Sub AbortWritesAbortFile()
@@ -172,6 +175,14 @@ Module Tests
         Check(messages.Last = "Nothing selected", "nothing selected reported")
         WaitFor(Function() File.Exists(Path.Combine(mon, "completed", "JobC.dat")), "the script after the deleted one run")
         Check(Not File.ReadAllText(Path.Combine(mon, "outOfHoursLog.txt")).Contains("JobB"), "deleted script never run")
+        Grid(f).ClearSelection()
+        RowOf(f, "JobA.dat").Selected = True
+        Grid(f).ContextMenuStrip.Items("DeleteItem").PerformClick()
+        Check(RowOf(f, "JobA.dat").Cells(0).Value = "Completed", "a completed script is not deleted")
+        Grid(f).ClearSelection()
+        RowOf(f, "JobB.dat").Selected = True
+        Grid(f).ContextMenuStrip.Items("RunNow").PerformClick()
+        Check(RowOf(f, "JobB.dat").Cells(0).Value = "Deleted", "a deleted script is not run")
     End Sub
 
     Sub ClosingRemovesMonitoringFile()
@@ -240,14 +251,15 @@ Module Tests
         Loop
     End Sub
 
-    ' Records the open message box's text and presses the queued answer, else OK.
+    ' Records the open message box's text and presses the queued answer, else OK, else Cancel.
     Sub AnswerDialog(sender As Object, e As EventArgs)
         For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList
             If dialog.GetType.Name = "MessageBoxForm" AndAlso dialog IsNot answered Then
                 answered = dialog
                 messages.Add(dialog.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog))
-                Dim answer As String = If(answers.Count > 0, answers.Dequeue, "OK")
-                dialog.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = answer).PerformClick()
+                Dim buttons As Dictionary(Of String, Button) = dialog.Controls.OfType(Of Button).ToDictionary(Function(b) b.Text.Replace("&", ""))
+                Dim answer As String = If(answers.Count > 0, answers.Dequeue, If(buttons.ContainsKey("OK"), "OK", "Cancel"))
+                buttons(answer).PerformClick()
             End If
         Next
     End Sub
