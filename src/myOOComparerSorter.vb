@@ -169,7 +169,7 @@ Public Class myOOScript
         End Set
     End Property
 
-    Public ReadOnly Property FullName() As String
+    Public ReadOnly Property FileName() As String
         Get
             If Not FileInfo Is Nothing Then Return FileInfo.Name
             Return ""
@@ -297,9 +297,9 @@ Public Class myOOScript
                 Else
                     ' Splits minutes into hours and minutes: 125 minutes gives 125 \ 60 = 2 and
                     ' 125 Mod 60 = 5.
-                    Dim r As Long = tTotal \ 60
-                    Dim rr As Long = tTotal Mod 60
-                    Me.RunTime = r & ":" & utils.myPadNum(CStr(rr), 2)
+                    Dim hours As Long = tTotal \ 60
+                    Dim minutes As Long = tTotal Mod 60
+                    Me.RunTime = hours & ":" & utils.myPadNum(CStr(minutes), 2)
                 End If
 
             End If

@@ -27,17 +27,17 @@ Partial Class ooHoursMonForm
         Me.Label1 = New System.Windows.Forms.Label()
         Me.tbMonFolder = New System.Windows.Forms.TextBox()
         Me.Label2 = New System.Windows.Forms.Label()
-        Me.cmdReset = New System.Windows.Forms.Button()
+        Me.cmdAbort = New System.Windows.Forms.Button()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.tbScript = New System.Windows.Forms.TextBox()
         Me.cmdDisable = New System.Windows.Forms.Button()
         Me.tbLog = New System.Windows.Forms.TextBox()
         Me.dgScripts = New System.Windows.Forms.DataGridView()
-        Me.colNo = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colStatus = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colName = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colPriority = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colOwner = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.colTime = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colSubmitted = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colStart = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colActStart = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colEndTime = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -77,17 +77,17 @@ Partial Class ooHoursMonForm
         Me.Label2.TabIndex = 4
         Me.Label2.Text = "Script Being Processed"
         '
-        'cmdReset
+        'cmdAbort
         '
-        Me.cmdReset.BackColor = System.Drawing.SystemColors.Control
-        Me.cmdReset.Location = New System.Drawing.Point(276, 17)
-        Me.cmdReset.Name = "cmdReset"
-        Me.cmdReset.Size = New System.Drawing.Size(54, 23)
-        Me.cmdReset.TabIndex = 5
-        Me.cmdReset.Text = "Abort"
-        Me.ToolTip1.SetToolTip(Me.cmdReset, "Abort Out of Hours Monitoring" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "and return Revit to use" & _
+        Me.cmdAbort.BackColor = System.Drawing.SystemColors.Control
+        Me.cmdAbort.Location = New System.Drawing.Point(276, 17)
+        Me.cmdAbort.Name = "cmdAbort"
+        Me.cmdAbort.Size = New System.Drawing.Size(54, 23)
+        Me.cmdAbort.TabIndex = 5
+        Me.cmdAbort.Text = "Abort"
+        Me.ToolTip1.SetToolTip(Me.cmdAbort, "Abort Out of Hours Monitoring" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "and return Revit to use" & _
         "r control")
-        Me.cmdReset.UseVisualStyleBackColor = False
+        Me.cmdAbort.UseVisualStyleBackColor = False
         '
         'tbScript
         '
@@ -124,7 +124,7 @@ Partial Class ooHoursMonForm
         Me.dgScripts.AllowUserToAddRows = False
         Me.dgScripts.AllowUserToOrderColumns = True
         Me.dgScripts.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.dgScripts.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.colNo, Me.colName, Me.colPriority, Me.colOwner, Me.colTime, Me.colStart, Me.colActStart, Me.colEndTime, Me.colRunTime})
+        Me.dgScripts.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.colStatus, Me.colName, Me.colPriority, Me.colOwner, Me.colSubmitted, Me.colStart, Me.colActStart, Me.colEndTime, Me.colRunTime})
         Me.dgScripts.ContextMenuStrip = Me.cms
         Me.dgScripts.Location = New System.Drawing.Point(29, 121)
         Me.dgScripts.Name = "dgScripts"
@@ -133,11 +133,11 @@ Partial Class ooHoursMonForm
         Me.dgScripts.Size = New System.Drawing.Size(941, 150)
         Me.dgScripts.TabIndex = 10
         '
-        'colNo
+        'colStatus
         '
-        Me.colNo.HeaderText = "Status"
-        Me.colNo.Name = "colNo"
-        Me.colNo.Width = 50
+        Me.colStatus.HeaderText = "Status"
+        Me.colStatus.Name = "colStatus"
+        Me.colStatus.Width = 50
         '
         'colName
         '
@@ -156,10 +156,10 @@ Partial Class ooHoursMonForm
         Me.colOwner.HeaderText = "Owner"
         Me.colOwner.Name = "colOwner"
         '
-        'colTime
+        'colSubmitted
         '
-        Me.colTime.HeaderText = "Submitted"
-        Me.colTime.Name = "colTime"
+        Me.colSubmitted.HeaderText = "Submitted"
+        Me.colSubmitted.Name = "colSubmitted"
         '
         'colStart
         '
@@ -209,7 +209,7 @@ Partial Class ooHoursMonForm
         Me.Controls.Add(Me.cmdDisable)
         Me.Controls.Add(Me.tbScript)
         Me.Controls.Add(Me.tbLog)
-        Me.Controls.Add(Me.cmdReset)
+        Me.Controls.Add(Me.cmdAbort)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.tbMonFolder)
         Me.Controls.Add(Me.Label1)
@@ -225,7 +225,7 @@ Partial Class ooHoursMonForm
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents tbMonFolder As System.Windows.Forms.TextBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents cmdReset As System.Windows.Forms.Button
+    Friend WithEvents cmdAbort As System.Windows.Forms.Button
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents tbLog As System.Windows.Forms.TextBox
     Friend WithEvents tbScript As System.Windows.Forms.TextBox
@@ -234,11 +234,11 @@ Partial Class ooHoursMonForm
     Friend WithEvents cms As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents DeleteItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents RunNow As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents colNo As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colStatus As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colName As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colPriority As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colOwner As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents colTime As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colSubmitted As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colStart As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colActStart As DataGridViewTextBoxColumn
     Friend WithEvents colEndTime As System.Windows.Forms.DataGridViewTextBoxColumn

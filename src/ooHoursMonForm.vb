@@ -31,10 +31,10 @@ Partial Public Class ooHoursMonForm
     End Enum
 
     Sub New()
-        Dim x As String() = Environment.GetCommandLineArgs()
-        autoFolder = x(1)
+        Dim args As String() = Environment.GetCommandLineArgs()
+        autoFolder = args(1)
         ' Quotes are stripped only here. autoFolder keeps the argument exactly as given.
-        autoFile = x(1).Replace(Chr(34), "") + "\" + autoFileName
+        autoFile = args(1).Replace(Chr(34), "") + "\" + autoFileName
         If Not File.Exists(autoFile) Then
             MsgBox("Automation file not found: " + autoFile)
             Exit Sub
@@ -132,7 +132,7 @@ Partial Public Class ooHoursMonForm
                 If fileSubmitted Then
                     ' overwrite is False, so a name clash in completed gets a numeric prefix
                     ' rather than replacing the older file.
-                    moveFile(monfolder + "\" + curOOScript.FullName, compFolder + "\" + curOOScript.FullName, False)
+                    moveFile(monfolder + "\" + curOOScript.FileName, compFolder + "\" + curOOScript.FileName, False)
                     Dim dgr As DataGridViewRow = findRowInDGV(curOOScript)
                     dgr.DefaultCellStyle.BackColor = Color.Coral
                     dgr.Cells(0).Value = myOOScript.myScriptStatus.Completed.ToString
@@ -274,11 +274,11 @@ Partial Public Class ooHoursMonForm
             Next
             ' Rows are built from the sorted list, so the grid starts in run order.
             ooScripts.Sort(New myOOComparerSorter)
-            Dim pastring As String = ""
+            Dim scriptStrings As String = ""
             For Each ooScript As myOOScript In ooScripts
-                pastring = pastring + ooScript.makeString
+                scriptStrings = scriptStrings + ooScript.makeString
             Next
-            Dim s(,) As String = utils.stringToArray(pastring, False, "}", "{", -1, -1)
+            Dim s(,) As String = utils.stringToArray(scriptStrings, False, "}", "{", -1, -1)
             utils.dataGridViewStuffer(s, dgScripts, False, 64, False, Nothing, True, False, False, Nothing, True)
         End If
         moveToRun()
@@ -342,7 +342,7 @@ Partial Public Class ooHoursMonForm
 
     End Sub
 
-    Private Sub cmdReset_Click(sender As Object, e As EventArgs) Handles cmdReset.Click
+    Private Sub cmdAbort_Click(sender As Object, e As EventArgs) Handles cmdAbort.Click
         ' Abort is signalled only by writing Abort.txt into the monitored folder.
         utils.textFileWrite(monfolder + "\" + abortFileName, "Abort", False, False, False, False)
     End Sub

@@ -120,7 +120,7 @@ Module Tests
     Sub AbortWritesAbortFile()
         Dim mon As String = NewMonitor("abort")
         Dim f As New ooHoursMonForm
-        CType(f.Controls("cmdReset"), Button).PerformClick()
+        CType(f.Controls("cmdAbort"), Button).PerformClick()
         Check(File.Exists(Path.Combine(mon, "Abort.txt")), "Abort.txt written")
     End Sub
 
