@@ -5,11 +5,6 @@ Public Class growTB
     Private tbh As Integer = 0
     Private tbw As Integer = 0
 
-    Private fhNew As Integer = 0
-    Private fwNew As Integer = 0
-    Private tbhNew As Integer = 0
-    Private tbwNew As Integer = 0
-
     Private thisForm As Form = Nothing
     Private thisTB As TextBox
 

@@ -291,7 +291,6 @@ Public Class myOOScript
                 ' A run shorter than one minute is counted as one minute, so the run time never
                 ' shows 0.
                 If tTotal = 0 Then tTotal = 1
-                Dim iTotal As Long = DateDiff(DateInterval.Hour, Me.StartedTimeDate, Me.EndedDate)
                 If tTotal < 60 Then
                     Me.RunTime = "0:" & utils.myPadNum(tTotal.ToString, 2)
                 Else
@@ -329,12 +328,12 @@ Public Class myOOScript
     ''' Cells 0, 6, 7 and 8 match makeString positions for status, started, ended and run time. Only
     ''' these fields change after loading.
     ''' </summary>
-    Public Shared Function updateDGRow(ByVal oos As myOOScript, ByVal row As DataGridViewRow)
+    Public Shared Sub updateDGRow(ByVal oos As myOOScript, ByVal row As DataGridViewRow)
         row.Cells(0).Value = oos.Status.ToString
         row.Cells(6).Value = oos.StartedTime
         row.Cells(7).Value = oos.Ended
         row.Cells(8).Value = oos.RunTime
-    End Function
+    End Sub
 
     Public Function decodeString(str As String) As myOOScript
         str = str.TrimEnd(New Char() {"}"c})

@@ -367,8 +367,8 @@ Partial Public Class ooHoursMonForm
                     dgr.Cells(2).Value = "ASAP"
                     dgr.Cells(5).Value = "ASAP"
                     Dim oo As myOOScript = ooScripts.ElementAt(findOOScript(dgr))
-                    ooScripts.ElementAt(findOOScript(dgr)).Priority = "ASAP"
-                    ooScripts.ElementAt(findOOScript(dgr)).StartTime = "ASAP"
+                    oo.Priority = "ASAP"
+                    oo.StartTime = "ASAP"
                 End If
             Next
         Else
@@ -391,7 +391,7 @@ Partial Public Class ooHoursMonForm
             For Each dgr As DataGridViewRow In dgScripts.SelectedRows
                 ' Only a waiting script is still in submitted to be deleted.
                 If dgr.Visible AndAlso dgr.Cells(0).Value = myOOScript.myScriptStatus.Waiting.ToString Then
-                    Dim s As String = CType(dgr.Cells(1).Value, String)
+                    Dim s As String = dgr.Cells(1).Value
                     dgr.Cells(0).Value = "Deleted"
                     dgr.DefaultCellStyle.BackColor = Color.PaleVioletRed
                     ' The script is moved out of submitted and into completed with a .del

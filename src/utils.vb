@@ -380,8 +380,6 @@ Public Class utils
 
         If headers IsNot Nothing AndAlso resolveColumns Then
 
-            Dim headerReference As List(Of String) = headers.ToList
-
             Dim toRemove As List(Of Integer) = New List(Of Integer)
 
             For Each col As DataGridViewColumn In dGrid.Columns
@@ -503,9 +501,7 @@ Public Class utils
 
         Try
 
-            Dim worked As String = File.ReadAllText(file_Name)
-
-            Return worked
+            Return File.ReadAllText(file_Name)
 
 
         Catch ex As Exception
@@ -532,8 +528,7 @@ Public Class utils
         Try
 
             If ignoreCommentLines = False Then
-                Dim worked() As String = File.ReadAllLines(file_Name)
-                Return worked
+                Return File.ReadAllLines(file_Name)
             End If
 
             Dim al As List(Of String) = New List(Of String)
